@@ -31,13 +31,13 @@ Module BBMASTER
     Friend Declare Unicode Function BitBlt Lib "gdi32.DLL" Alias "BitBlt" (ByVal hdcDest As IntPtr, ByVal nXDest As Integer, ByVal nYDest As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hdcSrc As IntPtr, ByVal nXSrc As Integer, ByVal nYSrc As Integer, ByVal dwRop As Integer) As Boolean
 
     'CONEXÕES
-    Friend conexao = New OleDbConnection(ConnectionStringAccess)
-
     Friend ConnectionStringAccess As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Application.Info.DirectoryPath & "\Base.accdb"
 
+    Friend conexao = New OleDbConnection(ConnectionStringAccess)
+
     'Servidor SQL - Acesso as demais Tabelas
-    Friend ServidorSQL As New SqlConnection(SERVIDOR)
     Friend SERVIDOR As String = "Data Source=172.16.0.100;Persist Security Info=True;User ID=sa;PWD=<senha>;Initial Catalog=DBTELLETIADES"
+    Friend ServidorSQL As New SqlConnection(SERVIDOR)
 
     Friend DirDiretorio As New DirectoryInfo(My.Application.Info.DirectoryPath)
 
@@ -374,7 +374,7 @@ Module BBMASTER
     End Function
 
     'LEITORA DE LETRAS NA STRING -     'Fazer o mesmo processo 2x para criar delimitadores...
-    Friend Function LeituraLETRAS(ByVal _ObjetText As String, ByVal _StringVerificar As String, ByVal _TextoSaida_AntesString As String, ByVal _TextoSaida_DepoisString As String)
+    Friend Function LeituraLETRAS(ByVal _ObjetText As String, ByVal _StringVerificar As String, ByRef _TextoSaida_AntesString As String, ByRef _TextoSaida_DepoisString As String)
         Dim cont2 As String
         Dim antes As String
         Dim depois As String
@@ -647,7 +647,7 @@ Module BBMASTER
             marcadores(p) = "?"
         Next
         Dim _List As String = "INSERT " & _tabela & " (" & _colunas & ") VALUES (" & String.Join(", ", marcadores) & ")"
-        Dim oledbcomm As New OleDb.OleDbCommand(_List, SqlComm)
+        Dim oledbcomm As New OleDb.OleDbCommand(_List, conexao)
         For p As Integer = 0 To partes.Length - 1
             oledbcomm.Parameters.AddWithValue("?", partes(p))
         Next
@@ -949,7 +949,7 @@ Module BBMASTER
     Friend Function WGET_INSERT_SQL(ByVal _tabela As String, ByVal _colunas As String, ByVal _valores As String, ByVal Usuario As String, ByVal Senha As String)
         'MotorSQL
 
-        Dim Comando As String = "Data Source=172.16.0.100;Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
+        Dim Comando As String = "Data Source=" & IPSQL & ";Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
         Dim conexao_sql = New System.Data.SqlClient.SqlConnection(Comando)
         Dim tabela As New DataTable
         Dim partes() As String = If(_valores, "").Split(New String() {"','"}, StringSplitOptions.None)
@@ -976,7 +976,7 @@ Module BBMASTER
     'ATUALIZAR Dados
     Friend Function WGET_UPDATE_SQL(ByVal _tabela As String, ByVal _valores As String, ByVal _WhereColuna1 As String, ByVal _WhereValor1 As String, ByVal Usuario As String, ByVal Senha As String)
         Try
-            Dim Comando As String = "Data Source=172.16.0.100;Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
+            Dim Comando As String = "Data Source=" & IPSQL & ";Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
             Dim conexao_sql = New System.Data.SqlClient.SqlConnection(Comando)
             Dim _UPDATE As String = "UPDATE " & _tabela & " set " & _valores & " where " & _WhereColuna1 & " like @WhereValor1"
             Dim SqlComm = New SqlClient.SqlCommand(_UPDATE, conexao_sql)
@@ -993,7 +993,7 @@ Module BBMASTER
     'DELETAR Dados
     Friend Function WGET_DELETE_SQL(ByVal _tabela As String, ByVal _Wherecoluna As String, ByVal _WhereValor As String, ByVal Usuario As String, ByVal Senha As String)
 
-        Dim Comando As String = "Data Source=172.16.0.100;Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
+        Dim Comando As String = "Data Source=" & IPSQL & ";Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
         Dim conexao_sql = New System.Data.SqlClient.SqlConnection(Comando)
         Dim tabela As New DataTable
         tabela.Clear()

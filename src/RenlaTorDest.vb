@@ -47,14 +47,14 @@ Public Class RenlaTorDest
     Dim d0, d1, d2, d3, d4, d5, d6, d7, d8, d9, d10, d11, d12, d13, d14, d15, d16, d17 As String
 
     ''' <summary>
-    ''' Reads and writes STATUS, not the pausar flag that the polling loop checks.
+    ''' Reads and writes the pausar flag that the polling loop checks.
     ''' </summary>
     Public Property Pausar1 As Boolean
         Get
-            Return STATUS
+            Return pausar
         End Get
         Set(ByVal value As Boolean)
-            STATUS = value
+            pausar = value
         End Set
     End Property
 
@@ -94,8 +94,9 @@ Public Class RenlaTorDest
         End Try
     End Function
     Public Function ConsultaNFE()
-        ' The URL is chosen again from iUF and iAmbiente every time polling starts.
+        ' The URL is chosen again from iUF and iAmbiente every time polling starts, and WebS calls it.
         UrlAcesso = WsUrls.BuscaURL(iUF, iAmbiente)
+        WebS = New C_WebService(UrlAcesso)
 
         Do
             ' The pause flag is read only at the top of each pass, so the current request always
@@ -117,8 +118,6 @@ Public Class RenlaTorDest
             Catch ex As Exception
 
             End Try
-            ' A response with indCont = 0 ends polling before its fields are saved.
-            If RetornoConsulta.indCont = 0 Then Exit Do
             '_____________________________________________
 
             d0 = RetornoConsulta.chNFE
@@ -146,6 +145,8 @@ Public Class RenlaTorDest
             ' Advanced even when SaveRow returns an error message, because its result is not
             ' checked.
             ultNSUCon = RetornoConsulta.ultNSU
+            ' A response with indCont = 0 is saved, then ends polling.
+            If RetornoConsulta.indCont = 0 Then Exit Do
             '_____________________________________________
 
         Loop
@@ -210,10 +211,6 @@ Public Class RenlaTorDest
 
     Public Function iQuery(ByVal Coluna As String, ByVal PalavraChave As String, ByVal Data As Object)
         Try
-            Try
-                ds.ReadXml(Diretorio)
-            Catch ex As Exception
-            End Try
             dt = ds.Tables("PelteRioManifest")
             dv = dt.DefaultView
             ' Doubling quotes keeps the keyword inside the literal. For example, O'Neil becomes
