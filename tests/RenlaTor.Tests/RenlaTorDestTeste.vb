@@ -11,7 +11,7 @@ Public Class RenlaTorDestTeste
     <Fact> Public Sub ConsultaGuardaCadaPaginaEmOrdemEPara()
         Dim Dest As RenlaTorDest = NovaConsulta(IniciarServico(3))
         Dest.PushONOFF()
-        Esperar(Function() IO.File.Exists(Dest.Diretorio) AndAlso Linhas(Dest.Diretorio, "UltNSU").Count >= 3)
+        Esperar(Function() Dest.dt.Rows.Count >= 3)
         Threading.Thread.Sleep(1000)
         Assert.Equal({"1", "2", "3"}, Linhas(Dest.Diretorio, "UltNSU"))
         Assert.Equal("Emitente 3", Linhas(Dest.Diretorio, "xNome")(2))
