@@ -331,7 +331,7 @@ Module BBMASTER
         BitBlt(dc2, 0, 0, Obj.ClientRectangle.Width, Obj.ClientRectangle.Height, dc1, 0, 0, 13369376)
         g1.ReleaseHdc(dc1)
         g2.ReleaseHdc(dc2)
-        MyImage.Save(My.Application.Info.DirectoryPath & "\PrintTemp.PNG")
+        MyImage.Save(IO.Path.Combine(My.Application.Info.DirectoryPath, "PrintTemp.PNG"))
         Return MyImage
     End Function
 
