@@ -47,6 +47,11 @@ Public Class BBMASTERTeste
         Assert.Equal({"Nome", "Cidade"}, Tabela.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal("Natal", Tabela.Rows(1)("Cidade"))
         Assert.Equal(0, ImportarExcel(IO.Path.Combine(Temp, "falta.xls"), "Planilha1").Tables.Count)
+        ' Aberta no Excel, a pasta vai para um arquivo na pasta temporária.
+        Dim Abertas = Function() IO.Directory.GetFiles(IO.Path.GetTempPath(), "Pasta*.xls").Length
+        Dim Antes As Integer = Abertas()
+        AbrirEXCEL(Grade)
+        Assert.Equal(Antes + 1, Abertas())
     End Sub
 
     <Fact> Public Sub AccessEnchaAGradeEUmComandoRuimDeixaAVazia()
@@ -58,6 +63,9 @@ Public Class BBMASTERTeste
         Assert.Equal("Recife", CType(Grade.DataSource, DataTable).Rows(0)("Cidade"))
         CriarTabela("SELECT * FROM Inexistente", Grade, "", Base)
         Assert.Equal(0, CType(Grade.DataSource, DataTable).Columns.Count)
+        IO.File.WriteAllText(IO.Path.Combine(Pasta, "DataAsset"), Base)
+        Assert.Equal(0, ContarMensagens(Sub() CriarTabelaAccess("N", "SELECT Nome FROM Clientes", Grade, "")))
+        Assert.Equal("Ana", CType(Grade.DataSource, DataTable).Rows(0)("Nome"))
     End Sub
 
     <Fact> Public Sub ImagemDeUmaJanelaMostradaNaoEVazia()

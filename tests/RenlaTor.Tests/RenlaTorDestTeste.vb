@@ -1,4 +1,4 @@
-Imports System.Xml
+Imports System.Security.Cryptography.X509Certificates
 
 Public Class RenlaTorDestTeste
 
@@ -50,5 +50,22 @@ Public Class RenlaTorDestTeste
             Dest.SetCertificadoNRS("")
         End Try
         Assert.Equal("Certificado 0BADC0DE não encontrado", Linhas(Dest.Diretorio, "msgResultado").Single)
+
+        ' Com o certificado no repositório "My" do usuário (o do Smtp de substituição), a consulta segue.
+        Dim Certificado As New X509Certificate2("/tmp/RenlaTor-smtp.crt")
+        Dim Repositorio As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        Repositorio.Open(OpenFlags.ReadWrite)
+        Repositorio.Add(Certificado)
+        Dest = NovaConsulta(IniciarServico(1))
+        Try
+            Dest.SetCertificadoNRS(Certificado.SerialNumber)
+            Dest.Pausar1 = False
+            Dest.ConsultaNFE()
+        Finally
+            Dest.SetCertificadoNRS("")
+            Repositorio.Remove(Certificado)
+            Repositorio.Close()
+        End Try
+        Assert.Equal("138", Linhas(Dest.Diretorio, "cStat").Single)
     End Sub
 End Class
