@@ -28,6 +28,11 @@ Friend Module Auxiliar
         Dim Porta As Integer = PortaLivre()
         Dim Servico As New Threading.Thread(Sub() NfeConsultaDest.Main({Porta.ToString, Arquivo, "1"})) With {.IsBackground = True}
         Servico.Start()
+        EsperarPorta(Porta)
+        Return "http://127.0.0.1:" & Porta & "/"
+    End Function
+
+    Friend Sub EsperarPorta(ByVal Porta As Integer)
         Esperar(Function()
                     Try
                         Using Cliente As New TcpClient("127.0.0.1", Porta)
@@ -37,8 +42,7 @@ Friend Module Auxiliar
                         Return False
                     End Try
                 End Function)
-        Return "http://127.0.0.1:" & Porta & "/"
-    End Function
+    End Sub
 
     ' Grava o RenlaTor.ini ao lado do programa, com o endereço do serviço e a tabela XML dada.
     Friend Sub EscreverIni(ByVal Endereco As String, ByVal Tabela As String)

@@ -13,7 +13,7 @@ Public Class SqlServidorTeste
     Private Shared Function IniciarSqlServidor() As Integer
         Dim Porta As Integer = PortaLivre()
         Call New Threading.Thread(Sub() SqlServidor.Main({Porta.ToString})) With {.IsBackground = True}.Start()
-        Threading.Thread.Sleep(500)
+        EsperarPorta(Porta)
         Return Porta
     End Function
 
