@@ -50,9 +50,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Sub SaveAs(ByVal Filename As String)
             Dim Celulas = Planilhas(0).Cells.Celulas
             Dim Texto As New Text.StringBuilder
+            Dim Colunas As Integer = If(Celulas.Count = 0, 0, Celulas.Keys.Max(Function(k) k.Item2))
             For Linha As Integer = 1 To If(Celulas.Count = 0, 0, Celulas.Keys.Max(Function(k) k.Item1))
                 Dim Valores As New List(Of String)
-                For Coluna As Integer = 1 To Celulas.Keys.Max(Function(k) k.Item2)
+                For Coluna As Integer = 1 To Colunas
                     Valores.Add(If(Celulas.ContainsKey((Linha, Coluna)), Convert.ToString(Celulas((Linha, Coluna)).Value), ""))
                 Next
                 Texto.AppendLine(String.Join(vbTab, Valores))
