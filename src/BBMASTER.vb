@@ -60,7 +60,7 @@ Module BBMASTER
         Dim Filesindir() As String = IO.Directory.GetFiles(dirPath)
         For Each Fleefile As String In Filesindir
             For Each allowedExt As String In allowedExtensions
-                If allowedExt = IO.Path.GetExtension(Fleefile) Then oImageList.Images.Add(Image.FromFile(Fleefile))
+                If allowedExt = IO.Path.GetExtension(Fleefile).ToUpper Then oImageList.Images.Add(Image.FromFile(Fleefile))
             Next
         Next
         Return oImageList
@@ -206,7 +206,9 @@ Module BBMASTER
                     Dim textline As String = oStreamReader.ReadLine
                     If (Mid(LCase(textline), 1, lenSection + 2) = "[" & LCase(section) & "]") And iniSection = False Then
                         iniSection = True
-                    ElseIf (Mid(LCase(textline), 1, lenKey) = LCase(searchKey)) And iniSection = True Then
+                    ElseIf Mid(textline, 1, 1) = "[" And iniSection = True Then
+                        Exit While
+                    ElseIf (LCase(Trim(Split(textline, "=")(0))) = LCase(searchKey)) And iniSection = True Then
                         eqpos = InStr(textline, "=")
                         foundvalue = Mid(textline, eqpos + 1)
 
@@ -291,7 +293,12 @@ Module BBMASTER
                         If (Mid(LCase(textline), 1, lenSection + 2) = "[" & LCase(section) & "]") And inisection = False Then
                             inisection = True
                             fout.WriteLine(textline)
-                        ElseIf (Mid(LCase(textline), 1, lenKey) = LCase(writeKey)) And inisection = True Then
+                        ElseIf Mid(textline, 1, 1) = "[" And inisection = True And secok = False Then
+                            'a seção acabou sem a chave: grava a chave antes da seção seguinte
+                            fout.WriteLine(newline)
+                            fout.WriteLine(textline)
+                            secok = True
+                        ElseIf (LCase(Trim(Split(textline, "=")(0))) = LCase(writeKey)) And inisection = True And secok = False Then
                             fout.WriteLine(newline)
                             secok = True
                         Else
@@ -331,6 +338,8 @@ Module BBMASTER
         BitBlt(dc2, 0, 0, Obj.ClientRectangle.Width, Obj.ClientRectangle.Height, dc1, 0, 0, 13369376)
         g1.ReleaseHdc(dc1)
         g2.ReleaseHdc(dc2)
+        g1.Dispose()
+        g2.Dispose()
         MyImage.Save(IO.Path.Combine(My.Application.Info.DirectoryPath, "PrintTemp.PNG"))
         Return MyImage
     End Function
@@ -346,6 +355,8 @@ Module BBMASTER
         BitBlt(dc2, 0, 0, Obj.ClientRectangle.Width, Obj.ClientRectangle.Height, dc1, 0, 0, 13369376)
         g1.ReleaseHdc(dc1)
         g2.ReleaseHdc(dc2)
+        g1.Dispose()
+        g2.Dispose()
         MyImage.Save(DiretorioEnomeArquivo)
         Return MyImage
     End Function
@@ -543,6 +554,7 @@ Module BBMASTER
             objAdapter1.Fill(DataSetAba, nomeAba) 'O adaptador preenche o DataSet retornando os dados da aba "planilha1" (nomeAba)
         Catch ex As Exception
             'Caso algum erro ocorra, será capturado aqui!
+            MSGERRO("", True)
         Finally
             'Isso acontece independente se algum erro acontecer ou não.
         End Try
@@ -883,7 +895,10 @@ Module BBMASTER
         Try
             Try
                 Dim sqlcomm As New SqlClient.SqlCommand(_COMANDO, ServerSQLCONN)
-                My.Computer.FileSystem.WriteAllText("C:\'Log.log", sqlcomm.CommandText, False)
+                Try
+                    My.Computer.FileSystem.WriteAllText("C:\'Log.log", sqlcomm.CommandText, False)
+                Catch ex As Exception
+                End Try
                 Using sqlAdapter As New SqlClient.SqlDataAdapter(sqlcomm)
                     sqlAdapter.Fill(tabela)
                 End Using
@@ -975,20 +990,23 @@ Module BBMASTER
     End Function
     'ATUALIZAR Dados
     Friend Function WGET_UPDATE_SQL(ByVal _tabela As String, ByVal _valores As String, ByVal _WhereColuna1 As String, ByVal _WhereValor1 As String, ByVal Usuario As String, ByVal Senha As String)
+        Dim Comando As String = "Data Source=" & IPSQL & ";Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
+        Dim conexao_sql = New System.Data.SqlClient.SqlConnection(Comando)
         Try
-            Dim Comando As String = "Data Source=" & IPSQL & ";Persist Security Info=True;User ID=" & Usuario & ";PWD=" & Senha & ";Initial Catalog=DBTELLETIA"
-            Dim conexao_sql = New System.Data.SqlClient.SqlConnection(Comando)
             Dim _UPDATE As String = "UPDATE " & _tabela & " set " & _valores & " where " & _WhereColuna1 & " like @WhereValor1"
             Dim SqlComm = New SqlClient.SqlCommand(_UPDATE, conexao_sql)
             SqlComm.Parameters.AddWithValue("@WhereValor1", If(_WhereValor1, ""))
-            My.Computer.FileSystem.WriteAllText("C:\SQL.txt", SqlComm.CommandText, False)
+            Try
+                My.Computer.FileSystem.WriteAllText("C:\SQL.txt", SqlComm.CommandText, False)
+            Catch ex As Exception
+            End Try
             conexao_sql.Open()
             SqlComm.ExecuteNonQuery()
         Catch ex As Exception
             MSGERRO(Err.Number, True)
 
         End Try
-        ServidorSQL.Close()
+        conexao_sql.Close()
     End Function
     'DELETAR Dados
     Friend Function WGET_DELETE_SQL(ByVal _tabela As String, ByVal _Wherecoluna As String, ByVal _WhereValor As String, ByVal Usuario As String, ByVal Senha As String)

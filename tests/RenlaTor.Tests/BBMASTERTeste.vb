@@ -26,6 +26,13 @@ Public Class BBMASTERTeste
         Assert.Equal("localhost", INI_Ler(Ini, "Banco", "Servidor").Trim)
         Assert.Equal("1433", INI_Ler(Ini, "Banco", "Porta").Trim)
         Assert.Equal("", INI_Ler(Ini, "Outra", "Porta"))
+        ' Uma chave nova entra na sua seção mesmo com outra depois; nem outra seção nem um prefixo respondem por ela.
+        INI_Escrever(Ini, "Outra", "Senha", "segredo", Temp)
+        INI_Escrever(Ini, "Banco", "Port", "1", Temp)
+        Assert.Equal("", INI_Ler(Ini, "Outra", "Port"))
+        Assert.Equal("1", INI_Ler(Ini, "Banco", "Port").Trim)
+        Assert.Equal("1433", INI_Ler(Ini, "Banco", "Porta").Trim)
+        Assert.Equal("", INI_Ler(Ini, "Banco", "Senha"))
     End Sub
 
     <Fact> Public Sub CNPJValidaOsDigitos()
@@ -46,7 +53,7 @@ Public Class BBMASTERTeste
         Dim Tabela As DataTable = ImportarExcel(Arquivo, "Planilha1").Tables("Planilha1")
         Assert.Equal({"Nome", "Cidade"}, Tabela.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal("Natal", Tabela.Rows(1)("Cidade"))
-        Assert.Equal(0, ImportarExcel(IO.Path.Combine(Temp, "falta.xls"), "Planilha1").Tables.Count)
+        Assert.Equal(1, ContarMensagens(Sub() ImportarExcel(IO.Path.Combine(Temp, "falta.xls"), "Planilha1")))
         ' Aberta no Excel, a pasta vai para um arquivo na pasta temporária.
         Dim Abertas = Function() IO.Directory.GetFiles(IO.Path.GetTempPath(), "Pasta*.xls").Length
         Dim Antes As Integer = Abertas()
@@ -101,6 +108,6 @@ Public Class BBMASTERTeste
                 Imagem.Save(IO.Path.Combine(Temp, Nome))
             End Using
         Next
-        Assert.Equal(2, fillImlWithFilesFromDir(Temp).Images.Count)
+        Assert.Equal(3, fillImlWithFilesFromDir(Temp).Images.Count)
     End Sub
 End Class

@@ -59,6 +59,21 @@ Public Class SqlServidorTeste
         Assert.Empty(Linhas(Grade))
     End Sub
 
+    <Fact> Public Sub SemGravarOLogEComUmaSoConexaoOsComandosSeguem()
+        ' Sem a pasta C: (como a raiz para um usuário comum), o log não se grava e o comando corre assim mesmo.
+        IO.Directory.Delete("C:", True)
+        ' Com uma só conexão no pool, o segundo UPDATE só corre se o primeiro fechou a sua.
+        IPSQL = "127.0.0.1," & Porta & ";Max Pool Size=1;Connect Timeout=3"
+        Assert.Equal(0, ContarMensagens(Sub()
+                                            WGET_UPDATE_SQL(Tabela, "Cidade = 'Olinda'", "Nome", "Ana", Usuario, Senha)
+                                            WGET_UPDATE_SQL(Tabela, "Nome = 'Bia'", "Nome", "Ana", Usuario, Senha)
+                                        End Sub))
+        Dim Grade As New DataGridView
+        IO.File.WriteAllText("DataAsset", Servidor)
+        WGET_CRIARTABELA_SQL("SELECT Nome, Cidade FROM " & Tabela, Grade, Usuario, Senha, "PARAM")
+        Assert.Equal({"Bia/Olinda"}, Linhas(Grade))
+    End Sub
+
     <Fact> Public Sub ComandoRecusadoSegueOCaminhoDeErro()
         Dim Grade As New DataGridView
         SQL_MULTI_TABLE("SELECT * FROM Inexistente", Grade, Servidor)
