@@ -50,5 +50,6 @@ Public Class FormPrincipal
 
     Private Sub Relogio_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Relogio.Tick
         LblSituacao.Text = Consulta.oSituation & "   " & Consulta.oCount
+        BotaoONOFF.Text = If(Consulta.pausar, "Iniciar", "Parar")
     End Sub
 End Class

@@ -8,6 +8,7 @@ Public Class RenlaTorDest
     ''AUXILIARES
     Dim DtPlay As String
     Dim ConsultaThread, ChecaLicensaThread As Threading.Thread
+    Dim Contexto As SynchronizationContext
     Public pausar As Boolean = True
     Public stop1 As Boolean = False
     Dim lvi As Windows.Forms.ListViewItem
@@ -69,7 +70,9 @@ Public Class RenlaTorDest
     Public Function PushONOFF()
         If pausar = True Then
             pausar = False
-            ConsultaThread = New Threading.Thread(AddressOf Me.ConsultaNFE)
+            Contexto = SynchronizationContext.Current
+            ' In the background, so that closing the window ends the program while a row waits for it.
+            ConsultaThread = New Threading.Thread(AddressOf Me.ConsultaNFE) With {.IsBackground = True}
             ConsultaThread.Start()
 
         Else
@@ -139,14 +142,22 @@ Public Class RenlaTorDest
             d16 = RetornoConsulta.xnome
             d17 = Now
 
-            SaveRow()
+            ' The row is added on the thread that started polling, where the grid bound to dt lives.
+            Dim Salvo As String
+            If Contexto Is Nothing Then
+                Salvo = SaveRow()
+            Else
+                Contexto.Send(Sub() Salvo = SaveRow(), Nothing)
+            End If
 
-
-            ' Advanced even when SaveRow returns an error message, because its result is not
-            ' checked.
-            ultNSUCon = RetornoConsulta.ultNSU
-            ' A response with indCont = 0 is saved, then ends polling.
-            If RetornoConsulta.indCont = 0 Then Exit Do
+            ' Advanced only when the row was saved; otherwise polling stops, and the next start asks for that page again.
+            If Salvo = "Ok!" Then
+                ultNSUCon = RetornoConsulta.ultNSU
+            Else
+                pausar = True
+            End If
+            ' A response with indCont = 0 is saved, then ends polling as a pause does.
+            If RetornoConsulta.indCont = 0 Then pausar = True
             '_____________________________________________
 
         Loop

@@ -18,6 +18,19 @@ Public Class RenlaTorDestTeste
         Assert.Equal({"138", "138", "138"}, Linhas(Dest.Diretorio, "cStat"))
     End Sub
 
+    <Fact> Public Sub PaginaQueNaoSeGuardaEPedidaDeNovo()
+        ' Antes de abrir a tabela a primeira página não se guarda: a consulta para e volta a pedi-la.
+        Dim Dest As RenlaTorDest = NovaConsulta(IniciarServico(3))
+        Dest.dt = Nothing
+        Dest.Pausar1 = False
+        Dest.ConsultaNFE()
+        Assert.Equal("PARADO", Dest.oSituation)
+        Dest.OpenOrCreateDB()
+        Dest.Pausar1 = False
+        Dest.ConsultaNFE()
+        Assert.Equal({"1", "2", "3"}, Linhas(Dest.Diretorio, "UltNSU"))
+    End Sub
+
     <Fact> Public Sub PesquisaFiltraAGradePorColunaEPalavra()
         Dim Dest As RenlaTorDest = NovaConsulta(IniciarServico(3))
         Dest.Pausar1 = False
