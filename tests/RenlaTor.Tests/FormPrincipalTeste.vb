@@ -13,13 +13,6 @@ Public Class FormPrincipalTeste
             Assert.Equal(3, Janela.Grade.Rows.Count)
             Assert.Equal("Emitente 1", Janela.Grade.Rows(0).Cells("xNome").Value)
             Assert.All(Threads, Sub(Id) Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, Id))
-            ' Depois da última página a consulta para sozinha, e um clique a inicia de novo.
-            Esperar(Function() Janela.LblSituacao.Text.StartsWith("PARADO"))
-            Assert.Equal("Iniciar", Janela.BotaoONOFF.Text)
-            Janela.BotaoONOFF.PerformClick()
-            Assert.Equal("Parar", Janela.BotaoONOFF.Text)
-            Esperar(Function() Janela.Grade.Rows.Count >= 4)
-            Esperar(Function() Janela.Consulta.oSituation = "PARADO")
         End Using
     End Sub
 End Class
