@@ -192,7 +192,6 @@ Module BBMASTER
         'abre um arquivo ini e retorna o valor "foundValue" da seção "section" com chave = "searchKey"
         Try
             Dim iniSection As Boolean = False
-            Dim lenKey As Integer = Len(searchKey)
             Dim lenSection As Integer = Len(section)
             Dim eqpos As Integer
             Dim foundvalue As String
@@ -248,7 +247,6 @@ Module BBMASTER
             Dim tempf As String 'arquivo ini temporário gerado separadamente
             Dim origf As String 'uma copia do arquivo ini original para leitura (para permitir Kill)
 
-            Dim lenKey As Integer = Len(writeKey)
             Dim lenSection As Integer = Len(section)
             Dim eof As String = eoffile
 
