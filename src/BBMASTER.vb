@@ -58,9 +58,9 @@ Module BBMASTER
     Friend Function fillImlWithFilesFromDir(ByRef dirPath As String) As ImageList
         Dim oImageList As New ImageList()
         Dim Filesindir() As String = IO.Directory.GetFiles(dirPath)
-        For Each Fleefile As String In Filesindir
+        For Each Arquivo As String In Filesindir
             For Each allowedExt As String In allowedExtensions
-                If allowedExt = IO.Path.GetExtension(Fleefile).ToUpper Then oImageList.Images.Add(Image.FromFile(Fleefile))
+                If allowedExt = IO.Path.GetExtension(Arquivo).ToUpper Then oImageList.Images.Add(Image.FromFile(Arquivo))
             Next
         Next
         Return oImageList
@@ -119,7 +119,7 @@ Module BBMASTER
     End Function
 
     'enviar email
-    Friend Function EnviarEmail(ByVal FromEmail As String, ByVal Password As String, ByVal ToEmail As String, ByVal Subject As String, ByVal Message As String, Optional ByVal Anexoo As String = Nothing) As Boolean
+    Friend Function EnviarEmail(ByVal FromEmail As String, ByVal Password As String, ByVal ToEmail As String, ByVal Subject As String, ByVal Message As String, Optional ByVal Anexo As String = Nothing) As Boolean
         Try
             Dim e_mail As New MailMessage()
             e_mail.From = New MailAddress(FromEmail)
@@ -133,8 +133,8 @@ Module BBMASTER
             Smtp_Server.EnableSsl = True
 
             ' Add the file attachment to this e-mail message.
-            If Not String.IsNullOrEmpty(Anexoo) Then
-                Dim file As New System.Net.Mail.Attachment(Anexoo, System.Net.Mime.MediaTypeNames.Application.Octet)
+            If Not String.IsNullOrEmpty(Anexo) Then
+                Dim file As New System.Net.Mail.Attachment(Anexo, System.Net.Mime.MediaTypeNames.Application.Octet)
                 e_mail.Attachments.Add(file)
             End If
 
