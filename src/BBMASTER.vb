@@ -157,9 +157,6 @@ Module BBMASTER
 
     Public Sub pd_PrintPage(ByVal sender As Object, ByVal e As Printing.PrintPageEventArgs) Handles Printout.PrintPage
 
-        Dim X As Integer = e.MarginBounds.X
-        Dim Y As Integer = e.MarginBounds.Y
-
         e.Graphics.DrawImage(img, 0, 0)
 
         e.HasMorePages = False
@@ -579,7 +576,6 @@ Module BBMASTER
         ' Abre o SaveFileDialog
         salvar.ShowDialog()
         ' Exibe o Excel
-        Dim NOVOx
         Dim app As Object = CreateObject("Excel.Application", "")
 
         ExportToExcel(_DataGridView, xlsOption.xlsSaveAs, salvar.FileName)
