@@ -26,7 +26,7 @@ Public Class C_WebService
 
     Public Class RetRetorno
         Public tpAmb, cStat, msgResultado, dhResp, indCont, ultNSU, cUF As String
-        Public chNFE, CNPJ, xnome, IE, DataEmi, digitalValor, dhRecbto, cSiteNF, CSiteCOnfig, dhevento, descEvento As String
+        Public chNFE, CNPJ, xnome, IE, DataEmi, digitalValor, dhRecbto, cSiteNF, CSiteConfig, dhevento, descEvento As String
         Public L_Retornos As New List(Of RetRecibo)
     End Class
 
@@ -85,7 +85,7 @@ Public Class C_WebService
                 Retorno.digitalValor = Ler(Doc, "digVal")
                 Retorno.dhRecbto = Ler(Doc, "dhRecbto")
                 Retorno.cSiteNF = Ler(Doc, "cSitNFe")
-                Retorno.CSiteCOnfig = Ler(Doc, "cSitConf")
+                Retorno.CSiteConfig = Ler(Doc, "cSitConf")
                 Retorno.dhevento = Ler(Doc, "dhEvento")
                 Retorno.descEvento = Ler(Doc, "descEvento")
             Next

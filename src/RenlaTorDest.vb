@@ -128,7 +128,7 @@ Public Class RenlaTorDest
             d2 = RetornoConsulta.IE
             d3 = RetornoConsulta.msgResultado
             d4 = RetornoConsulta.tpAmb
-            d5 = RetornoConsulta.CSiteCOnfig
+            d5 = RetornoConsulta.CSiteConfig
             d6 = RetornoConsulta.cSiteNF
             d7 = RetornoConsulta.cStat
             d8 = RetornoConsulta.cUF
