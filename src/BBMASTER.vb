@@ -223,7 +223,6 @@ Module BBMASTER
     'ESCREVER INI/XML
     Friend Function INI_Escrever(ByVal iniFile As String, ByVal section As String, ByVal writeKey As String, ByVal writeValue As String, ByVal plocal As String)
         Dim errNum As Integer = 0
-        Dim errMsg As String
         Try
             'cria ou modifica um arquivo ini no formato:
             '------ini text------
@@ -397,7 +396,6 @@ Module BBMASTER
         _TextoSaida_AntesString = antes
 
         cont2 = _ObjetText.Length
-        Dim _NewTEXT As String
         Do
             Try
 
